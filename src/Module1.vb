@@ -119,7 +119,7 @@ Module Module1
     Public Mode As String
     Public RST As String
     Public Rmks As String
-    Public set_mode As String
+    Public set_mode As String = ""
 
     Public ymd_yyyy As String '年月日から西暦を抽出
     Public ymd_mm As String   '年月日から月を抽出
@@ -372,7 +372,7 @@ Module Module1
         ymd_GMT = input_jst_date.ToUniversalTime()
 
 
-        Hamlog.ymd_utc = Format(ymd_GMT, "yyyy/MM/dd")
+        Hamlog.ymd_utc = Format(ymd_GMT, "yyyyMMdd")
         ' HH is 24-hour, so the result is always four digits, as TIME_ON:4 requires.
         Hamlog.hhmm_utc = Format(ymd_GMT, "HHmm")
 
@@ -488,5 +488,73 @@ Module Module1
             freq_c = ""
         End If
     End Sub
+
+    ''' <summary>
+    ''' The program's one job, started by the main window's button: writes the logbook records
+    ''' start_rec to end_rec to ClubLog.adi, eQSL.adi and LoTW.adi in strPath, each record to the
+    ''' sites whose filters pass it, then saves the range in thw2adi.ini.
+    ''' </summary>
+    Public Sub adif_output()
+        hdb_new_last_number = start_rec
+        out_filename_ClubLog = strPath & "ClubLog.adi"
+        out_filename_eQSL = strPath & "eQSL.adi"
+        out_filename_LoTW = strPath & "LoTW.adi"
+        FileOpen(fileNo2, out_filename_ClubLog, OpenMode.Output)
+        FileOpen(fileNo3, out_filename_eQSL, OpenMode.Output)
+        FileOpen(fileNo4, out_filename_LoTW, OpenMode.Output)
+        output_rec_ClubLog = 0
+        output_rec_eQSL = 0
+        output_rec_LoTW = 0
+
+        InitHamlogDLL()
+        HamlogOpen(ThreadIdOne, hamlog_hdb_dir, 0)
+        For rec As Integer = Val(start_rec) To Val(end_rec)
+            If THW_read(ThreadIdOne, rec, 0) = 0 Then Continue For
+            calls_c = read_field(0)
+            Hamlog.ymd_jst = read_field(1)
+            Hamlog.hhmm_jst = read_field(2)
+            his_c = read_field(3)
+            my_c = read_field(4)
+            freq_c = read_field(5)
+            mode_c = read_field(6)
+
+            Write_adif_clear()
+            If time_utc_jst = "JST" Then
+                JstToUtc()
+            Else
+                Dim logged As DateTime = DateTime.ParseExact(Hamlog.ymd_jst & " " & Hamlog.hhmm_jst, "yy/MM/dd HH:mm", Globalization.CultureInfo.InvariantCulture)
+                Hamlog.ymd_utc = Format(logged, "yyyyMMdd")
+                Hamlog.hhmm_utc = Format(logged, "HHmm")
+            End If
+            calls_chk = calls_c
+            check_JA_DX_sub()
+            Mode = mode_c
+
+            ' The selections only ever set their flags to 1.
+            ClubLog_out_jadx_flag = 0 : ClubLog_out_mode_flag = 0 : ClubLog_out_put_flag = 0
+            eQSL_out_jadx_flag = 0 : eQSL_out_mode_flag = 0 : eQSL_out_put_flag = 0
+            LoTW_out_jadx_flag = 0 : LoTW_out_mode_flag = 0 : LoTW_out_put_flag = 0
+            select_ClubLog()
+            select_eQSL()
+            select_LoTW()
+            Write_adif()
+        Next
+        HamlogClose(ThreadIdOne, 0)
+        DoneHamlogDLL()
+        FileClose(fileNo2, fileNo3, fileNo4)
+
+        hdb_now_last_number = end_rec
+        last_output_day_time = Format(Now, "yyyy/MM/dd HH:mm:ss")
+        last_output_start_end = start_rec & "-" & end_rec
+        ini_write()
+    End Sub
+
+    ''' <summary>
+    ''' Field index (0-based, in the logbook's field order) of the record THW_read loaded.
+    ''' </summary>
+    Private Function read_field(ByVal index As Integer) As String
+        THWVB_ReadBuffer(readbuffer, 1000, ThreadIdOne, index)
+        Return fNullCut(readbuffer.ToString)
+    End Function
 
 End Module
