@@ -62,9 +62,9 @@ Module Hamlog
     Public Declare Sub dbf_close Lib "Hamlog50.dll" (ByRef d As DbfHandle2)
     Public Declare Function dbf_rcount Lib "Hamlog50.dll" (ByRef d As DbfHandle2) As Integer
     Public Declare Function idx_search Lib "Hamlog50.dll" (ByRef p As IdxHandle, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef s As String, ByVal l As Integer) As Integer
-    Public Declare Function idx_back Lib "Hamlog50.dll" (ByVal p As IdxHandle) As Integer
-    Public Declare Function idx_top Lib "Hamlog50.dll" (ByVal p As IdxHandle) As Integer
-    Public Declare Function idx_bottom Lib "Hamlog50.dll" (ByVal p As IdxHandle) As Integer
+    Public Declare Function idx_back Lib "Hamlog50.dll" (ByRef p As IdxHandle) As Integer
+    Public Declare Function idx_top Lib "Hamlog50.dll" (ByRef p As IdxHandle) As Integer
+    Public Declare Function idx_bottom Lib "Hamlog50.dll" (ByRef p As IdxHandle) As Integer
     Public Declare Function SetDbsShare Lib "Hamlog50.dll" (ByVal i As Integer) As Boolean
     Public Declare Function idx_next Lib "Hamlog50.dll" (ByRef p As IdxHandle) As Integer
 
