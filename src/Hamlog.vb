@@ -137,8 +137,8 @@ Module Hamlog
     Public count_file_rec_filename As String
 
     Public readbuffer As StringBuilder = New StringBuilder(1000)
-    Public ThreadIdOne As Integer = 0
-    Public ThreadIdTwo As Integer = 1
+    Public LogHandleOne As Integer = 0
+    Public LogHandleTwo As Integer = 1
 
 
     Private hdb_dat(17) As String

@@ -507,9 +507,9 @@ Module Module1
         output_rec_LoTW = 0
 
         InitHamlogDLL()
-        HamlogOpen(ThreadIdOne, hamlog_hdb_dir, 0)
+        HamlogOpen(LogHandleOne, hamlog_hdb_dir, 0)
         For rec As Integer = Val(start_rec) To Val(end_rec)
-            If THW_read(ThreadIdOne, rec, 0) = 0 Then Continue For
+            If THW_read(LogHandleOne, rec, 0) = 0 Then Continue For
             calls_c = read_field(0)
             Hamlog.ymd_jst = read_field(1)
             Hamlog.hhmm_jst = read_field(2)
@@ -539,7 +539,7 @@ Module Module1
             select_LoTW()
             Write_adif()
         Next
-        HamlogClose(ThreadIdOne, 0)
+        HamlogClose(LogHandleOne, 0)
         DoneHamlogDLL()
         FileClose(fileNo2, fileNo3, fileNo4)
 
@@ -553,7 +553,7 @@ Module Module1
     ''' Field index (0-based, in the logbook's field order) of the record THW_read loaded.
     ''' </summary>
     Private Function read_field(ByVal index As Integer) As String
-        THWVB_ReadBuffer(readbuffer, 1000, ThreadIdOne, index)
+        THWVB_ReadBuffer(readbuffer, 1000, LogHandleOne, index)
         Return fNullCut(readbuffer.ToString)
     End Function
 
