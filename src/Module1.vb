@@ -337,7 +337,7 @@ Module Module1
         Dim ymd_yyyy_jst As Integer
 
         Dim ymd_hh_jst As Integer
-        Dim ymd_mm_jst_2 As Integer
+        Dim ymd_min_jst As Integer
         Dim ymd_ss_jst As Integer
 
         Dim hhmm_buf() As String
@@ -359,13 +359,13 @@ Module Module1
         ' A time without ":" yields one element, and reading hhmm_buf(1) then throws.
         hhmm_buf = Split(Hamlog.hhmm_jst, ":")                    'hhmm_jstの区切り文字(:)を含む13:14
         ymd_hh_jst = Val(hhmm_buf(0))                             'Cq utfの時を保存
-        ymd_mm_jst_2 = Val(hhmm_buf(1))                           'Cq utfの分を保存
+        ymd_min_jst = Val(hhmm_buf(1))                            'Cq utfの分を保存
         ymd_ss_jst = 0                                            'hhmm_jstに秒が無いため、ss=00)
 
 
         ' Throws for an impossible date or time; an empty field reads as 0 through Val, so a blank
         ' month or day fails here.
-        input_jst_date = New DateTime(ymd_yyyy_jst, ymd_mm_jst, ymd_dd_jst, ymd_hh_jst, ymd_mm_jst_2, ymd_ss_jst)
+        input_jst_date = New DateTime(ymd_yyyy_jst, ymd_mm_jst, ymd_dd_jst, ymd_hh_jst, ymd_min_jst, ymd_ss_jst)
 
         ' The value has Unspecified kind, so it is taken as the machine's local time. In UTC+9,
         ' 2017/03/08 08:30 becomes 2017/03/07 23:30 UTC, moving the date back a day.
