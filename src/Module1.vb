@@ -553,7 +553,7 @@ Module Module1
     ''' Field index (0-based, in the logbook's field order) of the record THW_read loaded.
     ''' </summary>
     Private Function read_field(ByVal index As Integer) As String
-        THWVB_ReadBuffer(readbuffer, 1000, LogHandleOne, index)
+        THWVB_ReadBuffer(readbuffer, readbuffer.Capacity, LogHandleOne, index)
         Return fNullCut(readbuffer.ToString)
     End Function
 
